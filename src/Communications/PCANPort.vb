@@ -25,7 +25,7 @@ Namespace Communications
             Dim retPcan As CANResult
             ' The adapter is always opened at 250 kbit/s with extended frames. Any result other
             ' than ERR_OK maps to PortNotConfigured.
-            retPcan = CANLight.Init(HardwareType.USB, Baudrates.Baud_250kBit, FramesType.INIT_TYPE_EX)
+            retPcan = CANLight.Init(HardwareType.USB, Baudrates.BAUD_250K, FramesType.INIT_TYPE_EX)
 
             Select Case retPcan
 
@@ -71,7 +71,7 @@ Namespace Communications
                     ' When the device number reports ERR_ILLHW, the adapter is opened at 250
                     ' kbit/s and queried again. Listing ports can therefore leave the adapter
                     ' initialised.
-                    ret1 = CANLight.Init(HardwareType.USB, Baudrates.Baud_250kBit, FramesType.INIT_TYPE_EX)
+                    ret1 = CANLight.Init(HardwareType.USB, Baudrates.BAUD_250K, FramesType.INIT_TYPE_EX)
 
                     If ret1 = CANResult.ERR_OK Then
                         ret1 = CANLight.GetUSBDeviceNr(nr)

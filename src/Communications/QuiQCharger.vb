@@ -1825,7 +1825,7 @@ Namespace Communications
         ''' Reads the charge, system and program queues in that order. A failure in one queue skips
         ''' the later ones. All three output lists are replaced with new lists before reading.
         ''' </summary>
-        Public Function GetEvents( _
+        Public Overloads Function GetEvents( _
             ByVal worker As System.ComponentModel.BackgroundWorker, _
             ByVal nFirstChargeEvent As Integer, _
             ByVal nLastChargeEvent As Integer, _
