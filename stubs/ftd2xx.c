@@ -27,7 +27,7 @@ enum { FT_OK = 0, FT_INVALID_HANDLE = 1, FT_DEVICE_NOT_FOUND = 2, FT_IO_ERROR = 
 #define DEVICE_SERIAL "FTSTAND1"
 #define DEVICE_DESC "TorvaNo USB Interface stand-in"
 #define UA_SIZE 64
-#define MAX_HANDLES 8
+#define MAX_HANDLES 64
 
 typedef struct { int used; int fd; int read_timeout_ms; } device;
 static device handles[MAX_HANDLES + 1];   /* handle 0 means closed */
@@ -142,6 +142,7 @@ int FT_Write(int h, const unsigned char *buf, int len, int *written) {
     if (fd < 0) return FT_IO_ERROR;
     while (*written < len) {
         ssize_t n = send(fd, buf + *written, len - *written, MSG_NOSIGNAL);
+        if (n < 0 && errno == EINTR) continue;
         if (n <= 0) return FT_IO_ERROR;
         *written += n;
     }
@@ -164,8 +165,12 @@ int FT_Read(int h, unsigned char *buf, int len, int *got) {
     while (*got < len) {
         long left = deadline - now_ms();
         struct pollfd p = { fd, POLLIN, 0 };
-        if (left <= 0 || poll(&p, 1, (int)left) <= 0) break;
+        if (left <= 0) break;
+        int ready = poll(&p, 1, (int)left);
+        if (ready < 0 && errno == EINTR) continue;   /* Mono's runtime signals */
+        if (ready <= 0) break;
         ssize_t n = recv(fd, buf + *got, len - *got, 0);
+        if (n < 0 && errno == EINTR) continue;
         if (n <= 0) break;
         *got += n;
     }
