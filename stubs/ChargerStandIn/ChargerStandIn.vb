@@ -306,8 +306,8 @@ Public Class ChargerStandIn
                 Next
             Else
                 Dim slot As Integer = pgmMode - &HFF02
-                registers(&H1180 + 2 * slot) = image(0) Or (image(1) << 8)
-                registers(&H1181 + 2 * slot) = (image(2) << 8) Or image(3)
+                registers(&H1180 + 2 * slot) = image(0) + image(1) * 256
+                registers(&H1181 + 2 * slot) = image(2) * 256 + image(3)
             End If
         End If
         pgmMode = -1
@@ -378,7 +378,7 @@ Public Class ChargerStandIn
             Dim length As Integer = req(pos + 2)
             If Word(req, pos) <> 0 Then Throw New ModbusException(2)
             Dim record As Byte() = Cipher(req.Skip(pos + 3).Take(length).ToArray())
-            queues(file)(record(0) Or (record(1) << 8)) = record
+            queues(file)(record(0) + record(1) * 256) = record
             body.AddRange(req.Skip(pos).Take(3))
             pos += 3 + length
         Loop
