@@ -463,7 +463,7 @@ Partial Public Class ModbusProtocol
 
             '/Calculate te total number of bytes in the response
             For Each subReq As ModbusProtocol.ReadSpecialSubRequest2 In SubRequest
-                NumBytes += (subReq.recNum And &H7F) + 3
+                NumBytes += subReq.Count + 3
             Next
 
             If (Me.Port.Request(TxMessage, RxMessage, NumBytes, 0) = ErrorCodes.Success) Then

@@ -1314,7 +1314,7 @@ Namespace Communications
                 ' under, over, timeout, overtemp, defective, fault
                 For i As Integer = 1 To 7
                     If (_RegVal And _CmpVal) > 0 Then
-                        rVal.Add(CType(i, ChargeFaults))
+                        rVal.Add(CType(_CmpVal, ChargeFaults))
                     End If
                     _CmpVal = _CmpVal * 2
                 Next
