@@ -144,7 +144,7 @@ Namespace Communications
 
                 Filter(GenerateCanId(DQ_CAN_ID, slave, 1, register.address))
 
-                If Port.Request(transmitMsg.DATA, receiveData, 1, 0) <> ErrorCodes.Success Then
+                If Port.Request(transmitMsg.ToDataBytes(), receiveData, 1, 0) <> ErrorCodes.Success Then
                     result = ExceptionCode.UnknownFailure
                     Exit For
                 Else

@@ -165,7 +165,7 @@ Namespace Communications
             ' On timeout errCode is still ERR_QRCVEMPTY. That result is logged, Failure is
             ' returned, and message keeps its old value.
             If errCode = CANResult.ERR_OK Then
-                message = msg.DATA
+                message = msg.ToDataBytes()
                 result = ErrorCodes.Success
                 log.WriteLine("RX: {0}", CBytesToHex(message))
             Else

@@ -324,7 +324,7 @@ Namespace Communications
             Dim rx() As Byte
             ' A transport failure or a reply that does not parse as a frame both map to
             ' UnknownFailure.
-            If Protocol.Port.Request(tx.DATA, rx, 1, 0) <> ErrorCodes.Success Then
+            If Protocol.Port.Request(tx.ToDataBytes(), rx, 1, 0) <> ErrorCodes.Success Then
                 Return CanProtocol.ExceptionCode.UnknownFailure
             ElseIf tx.FromDataBytes(rx) Then
                 Return Protocol.ExtractException(tx)
