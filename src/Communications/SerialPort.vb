@@ -117,7 +117,7 @@ Public Class SerialPort
             .Item(CFG_READ_TIMEOUT) = CStr(sp.ReadTimeout)
             .Item(CFG_SEND_DELAY_MS) = CStr(sendDelayMs)
             .Item(CFG_STOPBITS) = sStopBits
-            .Item(CFG_SINGLE_WIRE) = CStr(singleWire)
+            .Item(CFG_SINGLE_WIRE) = CStr(SingleWireLink)
             .Item(CFG_WRITE_TIMEOUT) = CStr(sp.WriteTimeout)
         End With
         Return cd
@@ -133,7 +133,7 @@ Public Class SerialPort
         ' Sends and receives lock the same object, so a send cannot slip between another caller's
         ' send and its echo read.
         SyncLock Me
-            If singleWire Then
+            If SingleWireLink Then
                 If length = 0 Then
                     ' A length of 0 means "whatever arrives". The method waits one full read
                     ' timeout and then reads only the bytes already buffered.
