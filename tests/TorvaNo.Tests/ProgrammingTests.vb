@@ -37,9 +37,14 @@ Public Class ProgrammingTests
         Using s As New StandIn(), app As New ProgrammerApp
             app.Charger = s.Quiq()
             Dim progress As New List(Of Integer)
+            Dim states As New List(Of ChargerStatus.ChargerConnect)
+            AddHandler app.ProgressReported, Sub(p, st)
+                                                 If st IsNot Nothing Then SyncLock states : states.Add(st.ChargerState) : End SyncLock
+                                             End Sub
 
             Assert.Equal(ProgrammingResult.Success, RunJob(app, Sub() app.ProgramEncFileAsync(enc), progress))
 
+            Assert.Contains(ChargerStatus.ChargerConnect.Programming, states)
             Assert.Contains(50, progress)
             Assert.Contains(100, progress)
             Dim status As ChargerStatus = app.Charger.GetStatus()
