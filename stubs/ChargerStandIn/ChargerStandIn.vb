@@ -197,6 +197,12 @@ Public Class ChargerStandIn
         Return value
     End Function
 
+    ''' <summary>The CRC of the programmed bytes so far, its wire bytes high byte first.</summary>
+    Private Function RunningCrc() As Integer
+        Dim c As Integer = Crc(pgmData)
+        Return ((c And &HFF) << 8) Or (c >> 8)
+    End Function
+
     Private Class ModbusException
         Inherits Exception
         Public ReadOnly Code As Byte
@@ -254,7 +260,7 @@ Public Class ChargerStandIn
     Private Function ReadRegister(ByVal address As Integer) As Integer
         Select Case address
             Case &H1C20 To &H1C25 : Return QueueBound(address)
-            Case &H1602 : Dim c As Integer = Crc(pgmData) : Return ((c And &HFF) << 8) Or (c >> 8)
+            Case &H1602 : Return RunningCrc()
             Case &H1441 : Return ReadRegister(&H1102)
         End Select
         If Not registers.ContainsKey(address) Then Throw New ModbusException(2)
@@ -426,7 +432,7 @@ Public Class ChargerStandIn
                 Select Case register
                     Case &H30 : value = canPassword
                     Case &H31 : value = canMode
-                    Case &H32 : Dim c As Integer = Crc(pgmData) : value = ((c And &HFF) << 8) Or (c >> 8)
+                    Case &H32 : value = RunningCrc()
                     Case Else
                         If Not canRegisters.TryGetValue(register, value) Then Throw New ModbusException(2)
                 End Select
@@ -452,8 +458,7 @@ Public Class ChargerStandIn
                     End Select
                     canMode = written
                 Case &H32
-                    Dim c As Integer = Crc(pgmData)
-                    If pgmMode < 0 OrElse written <> (((c And &HFF) << 8) Or (c >> 8)) Then Throw New ModbusException(4)
+                    If pgmMode < 0 OrElse written <> RunningCrc() Then Throw New ModbusException(4)
                 Case Else
                     Throw New ModbusException(2)
             End Select

@@ -5,7 +5,7 @@ Public Class ExampleTests
 
     <Fact>
     Public Sub Example_PrintsTheStatusThenProgramsTheFile()
-        Using s As New StandIn(File.ReadAllText("charger.txt"))
+        Using s As New StandIn()
             Dim output As New StringWriter
             Dim console As TextWriter = System.Console.Out
             System.Console.SetOut(output)
