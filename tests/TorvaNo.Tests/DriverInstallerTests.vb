@@ -24,7 +24,8 @@ Public Class DriverInstallerTests
         File.WriteAllText(driver, "#!/bin/sh" & vbLf & "echo ""$$ $*"" >> " & log & vbLf & "exec sleep 60" & vbLf)
         Run("chmod", "+x " & driver)
         Dim args As String = String.Format("{0}/MESSAGE={1} /DRIVERPATH={2} ""/ARGUMENTS=one two"" /TIMEOUTMS=300 TorvaNo.dll", If(uninstall, "/u ", ""), message, driver)
-        Using installer As Process = Process.Start(New ProcessStartInfo("mono", "installutil.exe " & args) With {.UseShellExecute = False, .RedirectStandardError = True})
+        Using installer As Process = Process.Start(New ProcessStartInfo("mono", "installutil.exe " & args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim output As Threading.Tasks.Task(Of String) = installer.StandardOutput.ReadToEndAsync()
             Dim errors As Threading.Tasks.Task(Of String) = installer.StandardError.ReadToEndAsync()
             Dim deadline As Date = Now.AddSeconds(60)
             Do Until installer.WaitForExit(300) OrElse Now > deadline
@@ -33,7 +34,7 @@ Public Class DriverInstallerTests
                 Next
             Loop
             Assert.True(installer.HasExited)
-            Assert.True(installer.ExitCode = 0, errors.Result)
+            Assert.True(installer.ExitCode = 0, output.Result & errors.Result)
         End Using
         Return File.ReadAllLines(log)
     End Function
