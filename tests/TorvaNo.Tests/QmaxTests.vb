@@ -56,6 +56,21 @@ Public Class QmaxTests
     End Sub
 
     <Fact>
+    Public Sub ReceiveFilter_AdmitsOnlyTheReplyOfTheFilteredRegister()
+        Using s As New StandIn()
+            Dim protocol As CanProtocol = s.Qmax().Protocol
+            Dim request As New TCLightMsg With {.ID = protocol.GenerateCanId(protocol.DQ_CAN_ID, 1, 0, 5), .MsgType = MsgTypes.MSGTYPE_EXTENDED}
+            Dim reply As Byte() = Nothing
+            protocol.Filter(protocol.GenerateCanId(protocol.DQ_CAN_ID, 1, 1, 6))
+            Assert.Equal(ErrorCodes.Failure, protocol.Port.Request(request.ToDataBytes(), reply, 3, 0))
+            protocol.Filter(protocol.GenerateCanId(protocol.DQ_CAN_ID, 1, 1, 5))
+            Assert.Equal(ErrorCodes.Success, protocol.Port.Request(request.ToDataBytes(), reply, 3, 0))
+            Assert.True(request.FromDataBytes(reply))
+            Assert.Equal(&H3, CInt(request.DATA(1)))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TCLightMsg_RoundTripsAWholeFrameAndRejectsOtherBytes()
         Dim msg As New TCLightMsg With {.ID = &H12345185, .MsgType = MsgTypes.MSGTYPE_EXTENDED, .Len = 3}
         msg.DATA(0) = 0 : msg.DATA(1) = &H12 : msg.DATA(2) = &H34
