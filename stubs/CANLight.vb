@@ -20,8 +20,9 @@ Namespace Communications.PCANLight
         End Function
 
         Public Shared Function VersionInfo(ByVal hw As HardwareType, ByRef info As String) As CANResult
-            If BusAddress() Is Nothing Then Return CANResult.ERR_ILLHW
-            info = "PCAN-Light stand-in" & vbLf & "UDP bus " & BusAddress().ToString()
+            Dim address As IPEndPoint = BusAddress()
+            If address Is Nothing Then Return CANResult.ERR_ILLHW
+            info = "PCAN-Light stand-in" & vbLf & "UDP bus " & address.ToString()
             Return CANResult.ERR_OK
         End Function
 

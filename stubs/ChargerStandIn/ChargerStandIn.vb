@@ -251,8 +251,13 @@ Public Class ChargerStandIn
         Return reply.ToArray()
     End Function
 
+    ''' <summary>The event queue whose first/last registers (1C20..1C25) hold this address.</summary>
+    Private Function QueueOf(ByVal address As Integer) As SortedDictionary(Of Integer, Byte())
+        Return queues(5 + (address - &H1C20) \ 2)
+    End Function
+
     Private Function QueueBound(ByVal address As Integer) As Integer
-        Dim queue As SortedDictionary(Of Integer, Byte()) = queues(5 + (address - &H1C20) \ 2)
+        Dim queue As SortedDictionary(Of Integer, Byte()) = QueueOf(address)
         If queue.Count = 0 Then Return 0
         Return If((address And 1) = 0, queue.Keys.First(), queue.Keys.Last())
     End Function
@@ -288,7 +293,7 @@ Public Class ChargerStandIn
             Case &H2000 : calPassword = value
             Case &H1C20, &H1C22, &H1C24
                 If value <> If(address = &H1C20, 0, &HC0DE) Then Throw New ModbusException(3)
-                queues(5 + (address - &H1C20) \ 2).Clear()
+                QueueOf(address).Clear()
             Case Else
                 If Not registers.ContainsKey(address) Then Throw New ModbusException(2)
                 registers(address) = value
