@@ -91,6 +91,11 @@ Partial Public Class EncFile
         Return GetEncData(bufData, startBuf)
     End Function
 
+    Public Function GetCanSWData(ByVal strVerSW As String, ByRef bufData() As Byte) As Boolean
+        bufData = Nothing
+        Return GetEncData(bufData, Utilities.CStrToBytes(String.Format("CanSoftware version={0}{1}{0}", Chr(&H22), strVerSW)))
+    End Function
+
     Public Function GetSWLowData(ByVal strLoaderVerSW As String, ByRef bufData() As Byte) As Boolean
         bufData = Nothing
         Dim startBuf() As Byte

@@ -20,6 +20,7 @@ Public Class ErrorLog
             Try
                 Dim fs = New FileStream(logName, FileMode.Create, FileAccess.Write, FileShare.Read, 8, FileOptions.WriteThrough)
                 internalLogfile = New StreamWriter(fs)
+                internalLogNumber = i
             Catch ex As Exception
                 internalLogfile = Nothing
                 Continue For

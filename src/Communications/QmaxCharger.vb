@@ -384,11 +384,8 @@ Namespace Communications
                         worker.ReportProgress(0, stat)
                     End If
 
-                    Dim dummy() As Byte
-                    ' This gives a one-byte array, so ProgramAllFlash sends exactly one 1-byte
-                    ' packet and then checks the row's CRC.
-                    ReDim dummy(0)
-                    If Not (ProgramAllFlash(Me.Slave, dummy, Utilities.CIntToBytes(row.crc), PGM.BEGIN_PROG_CAN_SW, worker, e)) Then
+                    Dim prog(0) As Byte
+                    If Not (enc.GetCanSWData(row.version, prog)) OrElse Not (ProgramAllFlash(Me.Slave, prog, Utilities.CIntToBytes(row.crc), PGM.BEGIN_PROG_CAN_SW, worker, e)) Then
                         result = ProgrammingResult.ProgrammingFailure
                     End If
                 End SyncLock
@@ -415,11 +412,8 @@ Namespace Communications
                         worker.ReportProgress(0, stat)
                     End If
 
-                    Dim dummy() As Byte
-                    ' As with the CAN software, one 1-byte packet is sent before the row's CRC is
-                    ' checked.
-                    ReDim dummy(0)
-                    If Not (ProgramAllFlash(Me.Slave, dummy, Utilities.CIntToBytes(row.crc), PGM.BEGIN_PROG_MAIN_SW, worker, e)) Then
+                    Dim prog(0) As Byte
+                    If Not (enc.GetSWData(row.version, prog)) OrElse Not (ProgramAllFlash(Me.Slave, prog, Utilities.CIntToBytes(row.crc), PGM.BEGIN_PROG_MAIN_SW, worker, e)) Then
                         result = ProgrammingResult.ProgrammingFailure
                     End If
                 End SyncLock

@@ -11,7 +11,7 @@ Imports System.Reflection
 Module InstallUtil
     Function Main(ByVal args As String()) As Integer
         Dim uninstall As Boolean = args.Any(Function(a) a.ToLowerInvariant() = "/u" OrElse a.ToLowerInvariant() = "/uninstall")
-        Dim assemblyPath As String = args.LastOrDefault(Function(a) Not a.StartsWith("/") AndAlso Not a.StartsWith("-"))
+        Dim assemblyPath As String = args.LastOrDefault(Function(a) Not ((a.StartsWith("/") OrElse a.StartsWith("-")) AndAlso a.Contains("=")) AndAlso a.ToLowerInvariant() <> "/u" AndAlso a.ToLowerInvariant() <> "/uninstall")
         If assemblyPath Is Nothing Then
             Console.Error.WriteLine("usage: installutil [/u] [/KEY=VALUE ...] ASSEMBLY")
             Return 2

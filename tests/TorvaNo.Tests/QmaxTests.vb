@@ -4,14 +4,18 @@ Imports Xunit
 
 Public Class QmaxTests
 
-    Private Shared Function EncWithCrc(ByVal crc As Integer) As EncFile
+    Private Shared ReadOnly CanImage As Byte() = EncFiles.AlgorithmImage(1, 4, 6, 27)
+    Private Shared ReadOnly MainImage As Byte() = EncFiles.AlgorithmImage(2, 2, 4, 21)
+
+    ''' <summary>Software and CanSoftware rows of one version, in the typed DataSet's order.</summary>
+    Private Shared Function QmaxEnc(Optional ByVal crc As Integer = -1) As EncFile
         Return EncFiles.ReadEnc(EncFiles.WriteEnc(EncFiles.EncXml(
-            String.Format("<CanSoftware version=""4.06"" parserVersion=""1.0"" data="""" crc=""{0}"" />", crc),
-            EncFiles.SoftwareRow("2.04", {0}, crc))))
+            EncFiles.SoftwareRow("2.04", MainImage, crc),
+            String.Format("<CanSoftware version=""2.04"" parserVersion=""1.0"" data=""{0}"" crc=""{1}"" />", EncFiles.DataText(CanImage), If(crc < 0, EncFiles.CrcOf(CanImage), crc)))))
     End Function
 
-    Private Shared Function Mode(ByVal charger As QmaxCharger) As Integer
-        Dim regs As New RegisterList From {New Register(&H31)}
+    Private Shared Function Read(ByVal charger As QmaxCharger, Optional ByVal register As Integer = &H31) As Integer
+        Dim regs As New RegisterList From {New Register(register)}
         Assert.Equal(0, charger.Protocol.ReadRegisters(charger.Slave, regs))
         Return regs(0).value
     End Function
@@ -28,10 +32,10 @@ Public Class QmaxTests
             Assert.Equal("2.03", status.Software.ToString())
             Assert.Contains("CAN Software:  4.05", status.ToString())
 
-            ' The code sends one zero byte for each image, so the rows' crc is that byte's CRC.
             app.Charger = charger
-            Assert.Equal(ProgrammingResult.Success, ProgrammingTests.RunJob(app, Sub() app.ProgramEncFileAsync(EncWithCrc(EncFiles.CrcOf({0})))))
-            Assert.Equal(&H101, Mode(charger))
+            Assert.Equal(ProgrammingResult.Success, ProgrammingTests.RunJob(app, Sub() app.ProgramEncFileAsync(QmaxEnc())))
+            Assert.Equal(&H101, Read(charger))
+            Assert.Equal(EncFiles.CrcOf(MainImage), Read(charger, &H32))
         End Using
     End Sub
 
@@ -39,8 +43,8 @@ Public Class QmaxTests
     Public Sub ProgramEncFile_WithAWrongCrc_FailsAndLeavesDisabledMode()
         Using s As New StandIn()
             Dim charger As QmaxCharger = s.Qmax()
-            Assert.Equal(ProgrammingResult.ProgrammingFailure, charger.ProgramEncFile(EncWithCrc(1234), Nothing, Nothing))
-            Assert.Equal(&H101, Mode(charger))
+            Assert.Equal(ProgrammingResult.ProgrammingFailure, charger.ProgramEncFile(QmaxEnc(1234), Nothing, Nothing))
+            Assert.Equal(&H101, Read(charger))
         End Using
     End Sub
 
