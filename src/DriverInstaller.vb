@@ -70,6 +70,7 @@ Imports System.Diagnostics
                 ' Timed out - end the process
                 MyProcess.Kill()
             End If
+            MyProcess.Dispose()
         Catch ex As Exception
             MsgBox(MsgString & vbCrLf & "Failed: " & vbCrLf & ex.ToString(), MsgBoxStyle.Exclamation, MsgString)
 

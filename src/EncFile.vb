@@ -80,6 +80,7 @@ Partial Public Class EncFile
             End If
         Catch ex As Exception
             log.WriteLine(ex.ToString())
+            inFile.Dispose()
         End Try
         Return fReturn
     End Function
@@ -133,22 +134,16 @@ Partial Public Class EncFile
                 Dim objstream As New GZipStream(cs, CompressionMode.Decompress, False)
 
                 Dim nBufArray(0) As Integer
-                ReadIntoBuffer(objstream, nBufArray)
-                ExtractData(nBufArray, bufData, startBuf)
+                fReturn = ReadIntoBuffer(objstream, nBufArray) AndAlso ExtractData(nBufArray, bufData, startBuf)
 
                 objstream.Dispose()
-
-                fReturn = True
             ElseIf nFirstByte = &H47 And nSecondByte = &H31 Then
                 Dim objstream As New GZipStream(fs, CompressionMode.Decompress, False)
 
                 Dim nBufArray(0) As Integer
-                ReadIntoBuffer(objstream, nBufArray)
-                ExtractData(nBufArray, bufData, startBuf)
+                fReturn = ReadIntoBuffer(objstream, nBufArray) AndAlso ExtractData(nBufArray, bufData, startBuf)
 
                 objstream.Dispose()
-
-                fReturn = True
             Else
                 fs.Dispose()
             End If
@@ -243,7 +238,7 @@ Partial Public Class EncFile
             Do
                 nChrRead = reader.ReadBlock(charBuffer, 0, nBufferSize)
                 If nChrRead > 0 Then
-
+                    If nTotalRead + nChrRead * 2 > binBuffer.Length Then ReDim Preserve binBuffer(binBuffer.Length * 2)
                     System.Buffer.BlockCopy(charBuffer, 0, buffer, 0, nChrRead * 2)
                     Dim n As Byte
                     For nBufIdx = 0 To nChrRead * 2 - 1

@@ -36,13 +36,13 @@ Public Class ErrorLog
     End Sub
 
 
-    Private Shared m_nStartStamp As Integer = -1
+    Private Shared m_nStartStamp As Integer = Integer.MinValue
     Private Function StampTheTime() As String
         Dim ticks As Integer = Environment.TickCount
         ' TickCount goes negative after about 24.9 days of uptime; restarting the base when it
         ' drops keeps the elapsed stamp non-negative.
-        If m_nStartStamp < 0 OrElse ticks < m_nStartStamp Then m_nStartStamp = ticks
-        Return String.Format("<{0:D10}>", ticks - m_nStartStamp)
+        If m_nStartStamp = Integer.MinValue OrElse ticks < m_nStartStamp Then m_nStartStamp = ticks
+        Return String.Format("<{0:D10}>", CLng(ticks) - m_nStartStamp)
     End Function
 
 
@@ -65,8 +65,10 @@ Public Class ErrorLog
                     End Try
                 End If
 
-                internalLogfile.WriteLine(Me.id & "(" & Thread.CurrentThread.ManagedThreadId & "):" & StampTheTime() & line, arg)
-                internalLogfile.Flush()
+                If internalLogfile IsNot Nothing Then
+                    internalLogfile.WriteLine(Me.id & "(" & Thread.CurrentThread.ManagedThreadId & "):" & StampTheTime() & line, arg)
+                    internalLogfile.Flush()
+                End If
             End If
 
             ' Attached writers still receive lines when no internal log file could be opened.

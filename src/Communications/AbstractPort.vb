@@ -43,7 +43,7 @@ Public MustInherit Class AbstractPort
                     If messageRx.Length >= messageTx.Length Then
                         '   strip TxData off the front of RxData
                         Dim newLen As Integer = messageRx.Length - messageTx.Length
-                        If (newLen > 0) Then
+                        If (newLen >= 0) Then
                             Dim temp(newLen - 1) As Byte
                             Array.ConstrainedCopy(messageRx, messageTx.Length, temp, 0, newLen)
                             messageRx = temp  '   reassign to the smaller array

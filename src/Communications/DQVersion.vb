@@ -25,8 +25,10 @@ Namespace Communications
 
         ' Implementation for IComparable interface
         Public Function CompareTo(ByVal other As DQVersion) As Integer Implements IComparable(Of DQVersion).CompareTo
-            ' Compares only Hi and Lo. New-type versions therefore all compare equal to each
-            ' other.
+            ' Two new-type versions compare by Major, Minor, Var and Build; otherwise Hi and Lo.
+            If Me.bIsNewType AndAlso other.bIsNewType Then
+                Return (((CLng(Major) * 256 + Minor) * 256 + Var) * 256 + Build).CompareTo(((CLng(other.Major) * 256 + other.Minor) * 256 + other.Var) * 256 + other.Build)
+            End If
             Return (Me.ToInteger() - other.ToInteger())
         End Function
 

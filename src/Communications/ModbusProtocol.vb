@@ -663,7 +663,7 @@ Partial Public Class ModbusProtocol
 
             '/If all stored records are the same, test if they are 0's of 255's (ones that we don't want)
             If (Not res) Then
-                If ((cmpVal = 0) OrElse (cmpVal = ModbusProtocol.MB_ADDRESS_MAX)) Then
+                If ((cmpVal <> 0) AndAlso (cmpVal <> ModbusProtocol.MB_ADDRESS_MAX)) Then
                     res = True
                 End If
             End If
@@ -733,7 +733,7 @@ Partial Public Class ModbusProtocol
         '/Error checking in the Request-Reponse 
         excErr = ExceptionCode.UnknownFailure
         If (commErr = ErrorCodes.Success) Then
-            excErr = Me.CheckFCEcho(buf, msgTx)
+            excErr = Me.CheckFCEcho(msgTx, buf)
         End If
 
         Return excErr
@@ -871,7 +871,7 @@ Partial Public Class ModbusProtocol
                 End If
 
                 'Until no more data to send or if there is a comm error
-            Loop Until (slicedData.Length < ModbusProtocol.PACKET_SIZE) Or _
+            Loop Until (bytesSent >= data.Length) Or _
                        (numAttempts >= 10)
             ' End of loop. Either we've sent all the packets or we've hit our 
             ' maximum resend attempt limit.
@@ -1134,6 +1134,8 @@ Partial Public Class ModbusProtocol
                 ' stops at the first comms or exception error, and values from earlier runs stay
                 ' written.
                 excErr = CheckFCReadWriteRegisters(msgTx, buf, readRegisters)
+            Else
+                excErr = ExceptionCode.UnknownFailure
             End If
         Loop
 
@@ -1475,6 +1477,8 @@ fileTypeCheck:
                 Return retExcept
 
             End If
+        Else
+            Return excErr
         End If
         '/Exits the function when complete
         Return ModbusProtocol.ExceptionCode.Success

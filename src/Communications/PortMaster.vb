@@ -78,27 +78,27 @@ Namespace Communications
 
             'Add serial ports
             Try
-                Dim xcom As New SerialPort
-                pNames.AddRange(xcom.GetPortNames)
-                xcom.Dispose()
+                Using xcom As New SerialPort
+                    pNames.AddRange(xcom.GetPortNames)
+                End Using
             Catch ex As Exception
                 log.WriteLine("Caught exception: {0}", ex.ToString())
             End Try
 
             'Add BELVOLOR-COMs
             Try
-                Dim qfp As New QuiqFtdiPort
-                pNames.AddRange(qfp.GetPortNames)
-                qfp.Dispose()
+                Using qfp As New QuiqFtdiPort
+                    pNames.AddRange(qfp.GetPortNames)
+                End Using
             Catch ex As Exception
                 log.WriteLine("Caught exception: {0}", ex.ToString())
             End Try
 
             'Add PCANs
             Try
-                Dim pcap As New PCANPort
-                pNames.AddRange(pcap.GetPortNames)
-                pcap.Dispose()
+                Using pcap As New PCANPort
+                    pNames.AddRange(pcap.GetPortNames)
+                End Using
             Catch ex As Exception
                 log.WriteLine("Caught exception: {0}", ex.ToString())
             End Try

@@ -117,9 +117,9 @@ Namespace Communications
         Protected Overrides Sub RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
             Dim result As ProgrammingResult = ProgrammingResult.ProgrammingFailure
 
-            ' Reading e.Result on a cancelled run throws, so cancellation is always reported as
-            ' ProgrammingFailure.
-            If Not (e.Cancelled) Then
+            ' Reading e.Result on a cancelled or failed run throws, so cancellation and an
+            ' exception in the work are always reported as ProgrammingFailure.
+            If Not (e.Cancelled) AndAlso e.Error Is Nothing Then
                 result = CType(e.Result, ProgrammingResult)
             End If
 

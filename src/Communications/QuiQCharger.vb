@@ -1214,7 +1214,7 @@ Namespace Communications
 
             ' Q5 scaling: a raw value of 800 gives 25.0. A failed read returns 0.0, which cannot
             ' be told apart from a real zero.
-            Return Temp / 32.0
+            Return Utilities.SignedQ5(Temp)
 
         End Function
 
@@ -1457,6 +1457,7 @@ Namespace Communications
                 retval = ClearEvents(REG_EVENTS.FirstChargeEvent, REG_EVENTS.LastChargeEvent, m_nFirstChargeEvent, m_nLastChargeEvent, CHARGE_ERASE_CODE)
             Catch ex As Exception
                 Trace.WriteLine("ClearChargeEvents called possibly without dongle/charger connected")
+                retval = ProgrammingResult.ProgrammingFailure
             End Try
 
             Return retval
@@ -1469,6 +1470,7 @@ Namespace Communications
                 retval = ClearEvents(REG_EVENTS.FirstSystemEvent, REG_EVENTS.LastSystemEvent, m_nFirstSystemEvent, m_nLastSystemEvent, SYSTEM_ERASE_CODE)
             Catch ex As Exception
                 Trace.WriteLine("ClearSystemEvents called possibly without dongle/charger connected")
+                retval = ProgrammingResult.ProgrammingFailure
             End Try
 
             Return retval
@@ -1481,6 +1483,7 @@ Namespace Communications
                 retval = ClearEvents(REG_EVENTS.FirstProgramEvent, REG_EVENTS.LastProgramEvent, m_nFirstProgramEvent, m_nLastProgramEvent, PROG_ERASE_CODE)
             Catch ex As Exception
                 Trace.WriteLine("ClearProgramEvents called possibly without dongle/charger connected")
+                retval = ProgrammingResult.ProgrammingFailure
             End Try
 
             Return retval
@@ -1509,6 +1512,7 @@ Namespace Communications
             SyncLock Protocol.Port
 
                 If Protocol.WriteRegisters(Slave, rl) <> ModbusProtocol.ExceptionCode.Success Then
+                    retval = ProgrammingResult.ProgrammingFailure
                 Else
                     retval = GetEventStartEnd(nFirstEvent, nLastEvent, nFirstRegAddr, nLastRegAddr)
 
@@ -1746,7 +1750,7 @@ Namespace Communications
             Dim retval As ProgrammingResult = ProgrammingResult.Success
 
             If nFirstEvent = 0 AndAlso nLastEvent = 0 Then
-                worker.ReportProgress(100, status)
+                If worker IsNot Nothing Then worker.ReportProgress(100, status)
                 Return retval
             End If
 
@@ -1767,52 +1771,50 @@ Namespace Communications
                     ' Update Status
                     status.chargerState = ChargerStatus.ChargerConnect.Uploading
                     ' Report Progress
-                    If worker IsNot Nothing Then
-                        Dim _SpSubReq As ReadSpecialSubRequest
-                        Dim _RealRecIDX As Integer
+                    Dim _SpSubReq As ReadSpecialSubRequest
+                    Dim _RealRecIDX As Integer
 
-                        _RealRecIDX = idx + nFirstEvent
-                        _SpSubReq = New ReadSpecialSubRequest
-                        _SpSubReq.Record = CType((idx + nFirstEvent), RecordNumber)
-                        _SpSubReq.Count = 1
-                        ' The request payload is four bytes: 3, the record number low byte, the
-                        ' record number high byte, and 1. For record 300 that is 3, &H2C, &H01, 1.
-                        ReDim _SpSubReq.Data(_RECORD_SIZE_BYTES - 1)
-                        _SpSubReq.Data(0) = 3
-                        _SpSubReq.Data(1) = CByte(_RealRecIDX And &HFF)
-                        _SpSubReq.Data(2) = CByte(_RealRecIDX >> 8)
-                        _SpSubReq.Data(3) = 1
-                        _LSTReadSpecSubRq = New List(Of ReadSpecialSubRequest)
-                        _LSTReadSpecSubRq.Add(_SpSubReq)
-                        _DwnLdMsg = String.Format("Requesting event #{0:D} (from {1:D} to {2:D})", _RealRecIDX, nFirstEvent, nLastEvent)
-                        log.WriteLine(_DwnLdMsg)
-                        Trace.WriteLine(_DwnLdMsg)
-                        _StartTime = Environment.TickCount
-                        If Protocol.ReadSpecial(Slave, fileNumber, _LSTReadSpecSubRq) = ModbusProtocol.ExceptionCode.Success Then
-                            dataEvents.Add(_LSTReadSpecSubRq(0).Data)
-                            ' Progress is the running index i over nEndIndex, capped at 1.0. With
-                            ' i = 9 and nEndIndex = 18, 50 is reported. A zero total reports 50
-                            ' for every record.
-                            tot_records_remaining = CDbl(nEndIndex)
-                            If tot_records_remaining = 0 Then
-                                percentage = 0.5
-                            Else
-                                percentage = CDbl(i) / tot_records_remaining
-                            End If
-                            If percentage > 1.0 Then
-                                percentage = 1.0
-                            End If
-                            Trace.WriteLine(String.Format("Time reading (no progress) was {0:D} msec", Environment.TickCount - _StartTime))
-                            Trace.WriteLine(String.Format("Events {0:F1}% complete.", percentage * 100))
-                            worker.ReportProgress(CInt(percentage * 100), status)
+                    _RealRecIDX = idx + nFirstEvent
+                    _SpSubReq = New ReadSpecialSubRequest
+                    _SpSubReq.Record = CType((idx + nFirstEvent), RecordNumber)
+                    _SpSubReq.Count = 1
+                    ' The request payload is four bytes: 3, the record number low byte, the
+                    ' record number high byte, and 1. For record 300 that is 3, &H2C, &H01, 1.
+                    ReDim _SpSubReq.Data(_RECORD_SIZE_BYTES - 1)
+                    _SpSubReq.Data(0) = 3
+                    _SpSubReq.Data(1) = CByte(_RealRecIDX And &HFF)
+                    _SpSubReq.Data(2) = CByte(_RealRecIDX >> 8)
+                    _SpSubReq.Data(3) = 1
+                    _LSTReadSpecSubRq = New List(Of ReadSpecialSubRequest)
+                    _LSTReadSpecSubRq.Add(_SpSubReq)
+                    _DwnLdMsg = String.Format("Requesting event #{0:D} (from {1:D} to {2:D})", _RealRecIDX, nFirstEvent, nLastEvent)
+                    log.WriteLine(_DwnLdMsg)
+                    Trace.WriteLine(_DwnLdMsg)
+                    _StartTime = Environment.TickCount
+                    If Protocol.ReadSpecial(Slave, fileNumber, _LSTReadSpecSubRq) = ModbusProtocol.ExceptionCode.Success Then
+                        dataEvents.Add(_LSTReadSpecSubRq(0).Data)
+                        ' Progress is the running index i over nEndIndex, capped at 1.0. With
+                        ' i = 9 and nEndIndex = 18, 50 is reported. A zero total reports 50
+                        ' for every record.
+                        tot_records_remaining = CDbl(nEndIndex)
+                        If tot_records_remaining = 0 Then
+                            percentage = 0.5
                         Else
-                            retval = ProgrammingResult.ProgrammingFailure
-                            worker.ReportProgress(100, status)
-                            Trace.WriteLine(String.Format("(failed) Time reading was {0:D} msec", Environment.TickCount - _StartTime))
-                            Exit For
+                            percentage = CDbl(i) / tot_records_remaining
                         End If
-                        Trace.WriteLine(String.Format("Time reading (with progress) was {0:D} msec", Environment.TickCount - _StartTime))
+                        If percentage > 1.0 Then
+                            percentage = 1.0
+                        End If
+                        Trace.WriteLine(String.Format("Time reading (no progress) was {0:D} msec", Environment.TickCount - _StartTime))
+                        Trace.WriteLine(String.Format("Events {0:F1}% complete.", percentage * 100))
+                        If worker IsNot Nothing Then worker.ReportProgress(CInt(percentage * 100), status)
+                    Else
+                        retval = ProgrammingResult.ProgrammingFailure
+                        If worker IsNot Nothing Then worker.ReportProgress(100, status)
+                        Trace.WriteLine(String.Format("(failed) Time reading was {0:D} msec", Environment.TickCount - _StartTime))
+                        Exit For
                     End If
+                    Trace.WriteLine(String.Format("Time reading (with progress) was {0:D} msec", Environment.TickCount - _StartTime))
                     i = i + 1
                 Next
             End SyncLock
@@ -2293,6 +2295,7 @@ Namespace Communications
             End If
 
             'New read to get stack remaining register, if it fails, return INVALID_STACKREAD instead of the register value
+            myListC.Clear()
             myListC.Add(REG_CHARGEOPS.StackSpaceRemaining, -1)
             ' This is a separate transaction, so a firmware without this register cannot fail the
             ' main reads above. On failure, the INVALID_STACKREAD sentinel is reported instead of

@@ -835,9 +835,8 @@ Namespace Communications
             Dim tmpPortname As String
 
             ' Keys are the names from GetSerialNumber and values are the driver serial numbers
-            ' used to open each device. SortedList.Add throws ArgumentException on a duplicate
-            ' key, for example two adapters whose user-area reads both failed and returned "".
-            ' That exception is not caught in this method.
+            ' used to open each device. A duplicate name, for example two adapters whose user-area
+            ' reads both failed and returned "", keeps the last adapter.
             Dim ret As New SortedList(Of String, String) 'Alphabetically sorted dictionary.
 
             'Find all devices matching FTDI and QUIC electronics descriptions
@@ -877,7 +876,7 @@ Namespace Communications
                                 ' The user area can only be read through an open handle, so each
                                 ' matching device is opened, read and closed here.
                                 tmpPortname = GetSerialNumber(tmpHandle, serialNumber)
-                                ret.Add(tmpPortname, serialNumber)
+                                ret(tmpPortname) = serialNumber
                                 ' The close status is ignored. The handle is released before the
                                 ' next device is examined.
                                 FT_Close(tmpHandle)
@@ -950,9 +949,8 @@ Namespace Communications
 
         ''' <summary>
         ''' Callers must pass a length of at most 512, the size of pvBuffer, because the driver
-        ''' writes up to length bytes into it. The result is Success whenever the port is open, even
-        ''' if both reads fail; read failures are only logged. If the port is closed, message is
-        ''' left untouched and PortNotConfigured is returned.
+        ''' writes up to length bytes into it. If both reads fail, the result is Failure. If the port
+        ''' is closed, message is left untouched and PortNotConfigured is returned.
         ''' </summary>
         Public Overrides Function ReceiveMessage(ByRef message() As Byte, ByVal length As Integer) As ErrorCodes
             Dim ret As ErrorCodes = ErrorCodes.Success
@@ -1019,6 +1017,7 @@ Namespace Communications
 
                     If tmpStatus <> FT_OK Then
                         log.WriteLine("RX: Error {0} reading from device.", tmpStatus)
+                        ret = ErrorCodes.Failure
                     End If
 
                     message = databuffer
@@ -1031,8 +1030,7 @@ Namespace Communications
 
         ''' <summary>
         ''' message must hold at least one byte, because message(0) is passed by reference as the
-        ''' start of the data. Only a short write with status OK returns Failure; a driver error is
-        ''' logged and the result stays Success.
+        ''' start of the data. A driver error or a short write is logged and returns Failure.
         ''' </summary>
         Public Overrides Function SendMessage(ByVal message() As Byte) As ErrorCodes
             Dim ret As ErrorCodes = ErrorCodes.Success
@@ -1046,6 +1044,7 @@ Namespace Communications
                     Dim tmpStatus As Integer = FT_Write_Bytes(handle, message(0), message.Length, tmpNumBytes)
                     If tmpStatus <> FT_OK Then
                         log.WriteLine("TX: Error {0} writing to device.", tmpStatus)
+                        ret = ErrorCodes.Failure
                     ElseIf tmpNumBytes <> message.Length Then
                         log.WriteLine("TX: Only wrote {0} of {1} bytes to device.", tmpNumBytes, message.Length)
                         ret = ErrorCodes.Failure

@@ -36,6 +36,17 @@ Public Class EncFileTests
     End Sub
 
     <Fact>
+    Public Sub GetSWData_ReadsPastALargeRowAndIsFalseForAMissingVersion()
+        Dim image As Byte() = AllBytes()
+        Dim enc As EncFile = EncFiles.ReadEnc(EncFiles.WriteEnc(EncFiles.EncXml(
+            EncFiles.AlgorithmRow(EncFiles.AlgorithmImage(5, 2, 0, 150000)), EncFiles.SoftwareRow("2.14", image))))
+        Dim data As Byte() = Nothing
+        Assert.True(enc.GetSWData("2.14", data))
+        Assert.Equal(image, data)
+        Assert.False(enc.GetSWData("9.99", data))
+    End Sub
+
+    <Fact>
     Public Sub ReadENC_RejectsFilesOfNeitherFormAndMissingFiles()
         Dim path As String = IO.Path.GetTempFileName()
         File.WriteAllBytes(path, {&H50, &H4B, 3, 4, 0, 0})

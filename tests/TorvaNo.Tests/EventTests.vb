@@ -73,6 +73,8 @@ Public Class EventTests
             Dim charger As QuiqCharger = Nothing, uploaded As Boolean
             Assert.Equal(ProgrammingResult.Success, Download(s, charger, uploaded))
             Assert.Equal(1, charger.ChargeEvents.Single().nEventNumber)
+            Assert.Equal(ProgrammingResult.Success, charger.GetEvents(Nothing, Nothing))
+            Assert.Equal(1, charger.ChargeEvents.Single().nEventNumber)
         End Using
     End Sub
 
@@ -84,6 +86,19 @@ Public Class EventTests
             Assert.False(uploaded)
             Assert.Empty(charger.ChargeEvents)
             Assert.Null(charger.SystemEvents)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WritingAndClearingEvents_FailWhenTheWriteIsLost()
+        Using s As New StandIn(StandIn.QuiqState & ChargeRecord(1))
+            Dim charger As QuiqCharger = s.Quiq()
+            Dim lost As Byte = 0
+            charger.Protocol.Port = New FailingPort(charger.Protocol.Port, Function(tx) tx(1) = lost)
+            lost = &H47
+            Assert.Equal(ProgrammingResult.ProgrammingFailure, charger.SetChargeEvent(New QuiqCharger.RawChargeEvent With {.nSize = 60}))
+            lost = &H17
+            Assert.Equal(ProgrammingResult.ProgrammingFailure, charger.ClearChargeEvents())
         End Using
     End Sub
 

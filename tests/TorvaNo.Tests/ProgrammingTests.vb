@@ -107,6 +107,31 @@ Public Class ProgrammingTests
     End Sub
 
     <Fact>
+    Public Sub ProgramEncFile_ResendsALastPacketThatFailedOnce()
+        Dim enc As EncFile = EncFiles.ReadEnc(EncFiles.WriteEnc(EncFiles.EncXml(EncFiles.AlgorithmRow(EncFiles.AlgorithmImage(77, 1, 0)))))
+        Using s As New StandIn()
+            Dim charger As QuiqCharger = s.Quiq()
+            Dim dropped As Boolean = False
+            charger.Protocol.Port = New FailingPort(charger.Protocol.Port, Function(tx)
+                                                                                If dropped OrElse tx(1) <> &H41 OrElse tx(4) >= 64 Then Return False
+                                                                                dropped = True
+                                                                                Return True
+                                                                            End Function)
+            Assert.Equal(ProgrammingResult.Success, charger.ProgramEncFile(enc, Nothing, Nothing))
+            Assert.True(dropped)
+            Assert.Equal(77, charger.Algorithms()(2).Id)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AJobThatThrows_CompletesWithProgrammingFailure()
+        Using app As New ProgrammerApp
+            app.Charger = New QmaxCharger
+            Assert.Equal(ProgrammingResult.ProgrammingFailure, RunJob(app, Sub() app.GetEvents()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CancelAsync_StopsProgrammingAndLeavesProgrammingMode()
         Dim enc As EncFile = EncFiles.ReadEnc(EncFiles.WriteEnc(EncFiles.EncXml(EncFiles.AlgorithmRow(EncFiles.AlgorithmImage(77, 1, 0, 64 * 200)))))
         Using s As New StandIn(), app As New ProgrammerApp

@@ -68,6 +68,8 @@ Public Class QuiqStatusTests
             charger = s.Quiq()
             s.Charger.Dispose()
             Assert.Equal("No Charger Detected", charger.GetStatus().ToString().Trim())
+            Assert.Equal(ErrorCodes.Failure, charger.Protocol.Port.SendMessage({37, 8, 0, 0}))
+            Assert.Equal(ModbusProtocol.ExceptionCode.UnknownFailure, CType(charger.Protocol.ReadRegisters(charger.Slave, New RegisterList From {New Register(&H1100)}), ModbusProtocol.ExceptionCode))
         End Using
     End Sub
 
@@ -79,6 +81,13 @@ Public Class QuiqStatusTests
             Assert.Equal(ChargerStatus.ChargerConnect.FirmwareOnly, status.ChargerState)
             Assert.Contains("No Valid Software Detected", status.ToString())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Versions_OfTheNewForm_OrderByTheirParts()
+        Assert.True(New DQVersion(1, 2, 3).CompareTo(New DQVersion(1, 10, 0)) < 0)
+        Assert.True(New DQVersion(2, 0, 0, 1).CompareTo(New DQVersion(1, 9, 9, 9)) > 0)
+        Assert.True(New DQVersion(2, 14).CompareTo(New DQVersion(2, 5)) > 0)
     End Sub
 
     <Fact>

@@ -84,7 +84,7 @@ Public Class ReadingTests
 
     <Fact>
     Public Sub Diagnostics_FailOnUnwantedMemory()
-        Using s As New StandIn(StandIn.QuiqState & DebugMemory.Replace("mem AFFE 0D90", "mem AFFE 0D91") & "mem 4000 555555555555555555555555555555555555555555555555" & vbLf)
+        Using s As New StandIn(StandIn.QuiqState & DebugMemory.Replace("mem AFFE 0D90", "mem AFFE 0D91") & "mem 4000 FFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFFF" & vbLf)
             Dim protocol As ModbusProtocol = s.Quiq().Protocol
             Assert.False(protocol.IsLowMemoryValid(37))
             Dim flags As New List(Of UShort), commOK As Boolean
@@ -92,6 +92,16 @@ Public Class ReadingTests
             Assert.True(commOK)
             Assert.Equal(&H910DUS, flags(9))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Echo_FailsWithoutAnAnswerAndGivesTheExceptionOfAnExceptionReply()
+        Using s As New StandIn()
+            Assert.Equal(ModbusProtocol.ExceptionCode.UnknownFailure, s.Quiq().Protocol.Echo(36, {1, 2, 3}))
+        End Using
+        Dim crc As Byte() = ModbusProtocol.GenerateCrc({37, &H88, 1})
+        Dim protocol As New ModbusProtocol With {.Port = New ReplyPort({37, &H88, 1, crc(0), crc(1)})}
+        Assert.Equal(ModbusProtocol.ExceptionCode.IllegalFunction, protocol.Echo(37, {1, 2, 3}))
     End Sub
 
     ''' <summary>A port that answers every request with one fixed reply after the echo.</summary>

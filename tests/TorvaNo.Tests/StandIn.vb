@@ -54,3 +54,40 @@ Public Class StandIn
         Environment.SetEnvironmentVariable("PCAN_STANDIN", Nothing)
     End Sub
 End Class
+
+''' <summary>Passes each request on to another port, except those the rule picks: they fail as on
+''' a lost line.</summary>
+Public Class FailingPort
+    Inherits AbstractPort
+    Private ReadOnly inner As AbstractPort
+    Private ReadOnly fails As Func(Of Byte(), Boolean)
+
+    Public Sub New(ByVal inner As AbstractPort, ByVal fails As Func(Of Byte(), Boolean))
+        MyBase.New("FailingPort")
+        Me.inner = inner
+        Me.fails = fails
+    End Sub
+
+    Public Overrides Function Request(ByVal messageTx As Byte(), ByRef messageRx As Byte(), ByVal length As Integer, ByVal retries As Integer) As ErrorCodes
+        If fails(messageTx) Then Return ErrorCodes.Failure
+        Return inner.Request(messageTx, messageRx, length, retries)
+    End Function
+
+    Protected Overrides Sub DiscardInBuffer()
+    End Sub
+    Public Overrides Function Configure(ByVal config As ConfigureDictionary) As ErrorCodes
+        Return inner.Configure(config)
+    End Function
+    Public Overrides Function GetPortNames() As List(Of String)
+        Return inner.GetPortNames()
+    End Function
+    Public Overrides Function GetConfiguration() As ConfigureDictionary
+        Return inner.GetConfiguration()
+    End Function
+    Public Overrides Function SendMessage(ByVal message As Byte()) As ErrorCodes
+        Return inner.SendMessage(message)
+    End Function
+    Public Overrides Function ReceiveMessage(ByRef message As Byte(), ByVal length As Integer) As ErrorCodes
+        Return inner.ReceiveMessage(message, length)
+    End Function
+End Class
