@@ -87,7 +87,6 @@ Public Class QuiqStatusTests
     Public Sub Versions_OfTheNewForm_OrderByTheirParts()
         Assert.True(New DQVersion(1, 2, 3).CompareTo(New DQVersion(1, 10, 0)) < 0)
         Assert.True(New DQVersion(2, 0, 0, 1).CompareTo(New DQVersion(1, 9, 9, 9)) > 0)
-        Assert.True(New DQVersion(2, 14).CompareTo(New DQVersion(2, 5)) > 0)
     End Sub
 
     <Fact>

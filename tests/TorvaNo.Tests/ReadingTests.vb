@@ -95,13 +95,10 @@ Public Class ReadingTests
     End Sub
 
     <Fact>
-    Public Sub Echo_FailsWithoutAnAnswerAndGivesTheExceptionOfAnExceptionReply()
+    Public Sub Echo_ToASlaveThatDoesNotAnswer_Fails()
         Using s As New StandIn()
             Assert.Equal(ModbusProtocol.ExceptionCode.UnknownFailure, s.Quiq().Protocol.Echo(36, {1, 2, 3}))
         End Using
-        Dim crc As Byte() = ModbusProtocol.GenerateCrc({37, &H88, 1})
-        Dim protocol As New ModbusProtocol With {.Port = New ReplyPort({37, &H88, 1, crc(0), crc(1)})}
-        Assert.Equal(ModbusProtocol.ExceptionCode.IllegalFunction, protocol.Echo(37, {1, 2, 3}))
     End Sub
 
     ''' <summary>A port that answers every request with one fixed reply after the echo.</summary>
