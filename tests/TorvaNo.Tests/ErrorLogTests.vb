@@ -27,7 +27,8 @@ Public Class ErrorLogTests
         Assert.Matches("^LogTest\(" & Threading.Thread.CurrentThread.ManagedThreadId & "\):<\d{10}>first " & marker & " 42\r?\n$", copied)
         Dim file As String = FileWith("second " & marker)
         Assert.NotNull(file)
-        Assert.Equal(file, FileWith(copied.Trim()))
+        ' Each writer stamps its own copy, so a tick may pass between them; the text after the stamp is the same.
+        Assert.Equal(file, FileWith(">first " & marker & " 42"))
     End Sub
 
     <Fact>
