@@ -224,7 +224,7 @@ Partial Public Class EncFile
 
     Private Function ReadIntoBuffer(ByVal stream As GZipStream, ByRef nBuf() As Integer) As Boolean
         Dim reader As New StreamReader(stream, System.Text.Encoding.UTF8)
-        Dim nChrRead As Integer = 0 ' Number of characters read from XAMX file each time
+        Dim nChrRead As Integer = 0 ' Number of characters read from the XML file each time
         Dim nTotalRead As Integer = 0
         Dim nBufIdx As Integer
         Const nBufferSize As Integer = 512

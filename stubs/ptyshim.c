@@ -1,6 +1,6 @@
 /*
- * Stand-in for a UART's modem lines, only for talking to a COM port that is a pseudo-terminal
- * (J13). Loaded with LD_PRELOAD=libptyshim.so: the modem-line ioctls that Mono's SerialPort
+ * Stand-in for a UART's modem lines, only for talking to a COM port that is a pseudo-terminal.
+ * Loaded with LD_PRELOAD=libptyshim.so: the modem-line ioctls that Mono's SerialPort
  * makes (TIOCMGET, TIOCMSET, TIOCMBIS, TIOCMBIC) succeed on a pty, which refuses them; TIOCMGET
  * then reports DSR, CTS and CD as set. Every other call goes to the real ioctl.
  */
