@@ -42,11 +42,11 @@ Namespace Communications
             ' The choice is made by name prefix, for example "PCAN-USB1" gives a PCANPort. An
             ' unrecognised name returns before the assignment, so any previously chosen device
             ' stays in place.
-            If Left(portName, "DQCOM-".Length) = "DQCOM-" Then
+            If Left(portName, QuiqFtdiPort.QUIQ_FTDI_COM.Length) = QuiqFtdiPort.QUIQ_FTDI_COM Then
                 device = New QuiqFtdiPort
-            ElseIf Left(portName, "COM".Length) = "COM" Then
+            ElseIf Left(portName, SerialPort.SERIAL_PORT_PREFIX.Length) = SerialPort.SERIAL_PORT_PREFIX Then
                 device = New SerialPort
-            ElseIf Left(portName, "PCAN-".Length) = "PCAN-" Then
+            ElseIf Left(portName, PCANPort.PCAN_COM.Length) = PCANPort.PCAN_COM Then
                 device = New PCANPort
             Else
                 Return ErrorCodes.BadConfiguration 'invalid portname specified.
