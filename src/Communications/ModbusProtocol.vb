@@ -243,15 +243,14 @@ Partial Public Class ModbusProtocol
         Dim j As Integer
         Dim nRetVal As Boolean
         Dim nRetInt As UInt16
-        Dim nGrab As Integer
+        Dim fileNumber As Integer
         Dim cGrabData() As Byte
         Dim arrReadSpecialSubReq(-1) As ModbusProtocol.ReadSpecialSubRequest2       'Holds all Modbus Requests
         Dim subResponseArr(-1) As ModbusProtocol.ReadSpecialSubResponse
         Dim nCommErr As Integer
 
         nRetVal = True
-        ' 4 is passed as the file number.
-        nGrab = 4
+        fileNumber = FILE_DEBUG
 
         ReDim arrReadSpecialSubReq(9)
 
@@ -267,7 +266,7 @@ Partial Public Class ModbusProtocol
         ' bCommOK reflects only the read result. After a failed read no response is copied, so the
         ' result stays True with bCommOK False; callers must check bCommOK.
         bCommOK = False
-        nCommErr = Me.ReadFileSingle(slaveAddress, nGrab, arrReadSpecialSubReq, subResponseArr)
+        nCommErr = Me.ReadFileSingle(slaveAddress, fileNumber, arrReadSpecialSubReq, subResponseArr)
 
         For i = 0 To subResponseArr.Length - 1
 
@@ -315,14 +314,14 @@ Partial Public Class ModbusProtocol
         Dim nRes As UInt64
         Dim nRetVal As Boolean
         Dim nRetVar As UInt64
-        Dim nGrab As Integer
+        Dim fileNumber As Integer
         Dim cGrabData() As Byte
         Dim arrReadSpecialSubReq(-1) As ModbusProtocol.ReadSpecialSubRequest2       'Holds all Modbus Requests
         Dim subResponseArr(-1) As ModbusProtocol.ReadSpecialSubResponse
         Dim nCommErr As Integer
 
         nRetVal = True
-        nGrab = 4
+        fileNumber = FILE_DEBUG
 
         ReDim arrReadSpecialSubReq(2)
 
@@ -340,7 +339,7 @@ Partial Public Class ModbusProtocol
         Try
             ' A failed read returns -1, which Convert.ToUInt64 rejects with an OverflowException.
             ' The catch then leaves nRetTicks unchanged and the loop never runs.
-            nRes = Convert.ToUInt64(Me.ReadFileSingle(slaveAddress, nGrab, arrReadSpecialSubReq, subResponseArr))
+            nRes = Convert.ToUInt64(Me.ReadFileSingle(slaveAddress, fileNumber, arrReadSpecialSubReq, subResponseArr))
 
             nRetTicks = 0
             nRetVar = 1
@@ -392,7 +391,7 @@ Partial Public Class ModbusProtocol
         Dim i As Integer
         Dim nRetVal As Boolean
         Dim nRetVar As UInt16
-        Dim nGrab As Integer
+        Dim fileNumber As Integer
         Dim cGrabData() As Byte
         Dim arrReadSpecialSubReq(-1) As ModbusProtocol.ReadSpecialSubRequest2       'Holds all Modbus Requests
         Dim subResponseArr(-1) As ModbusProtocol.ReadSpecialSubResponse
@@ -400,9 +399,9 @@ Partial Public Class ModbusProtocol
 
         nRetVal = True
 
-        nGrab = ModbusProtocol.FILE_CHARGE_EVENTREC
+        fileNumber = ModbusProtocol.FILE_CHARGE_EVENTREC
         If bSystemEvents Then
-            nGrab = ModbusProtocol.FILE_SYSTEM_EVENTREC
+            fileNumber = ModbusProtocol.FILE_SYSTEM_EVENTREC
         End If
 
         ReDim arrReadSpecialSubReq(2)
@@ -600,7 +599,7 @@ Partial Public Class ModbusProtocol
 
         Dim res As Boolean
         Dim reqCnt As Integer
-        Dim numByte As Integer
+        Dim fileNumber As Integer
         Dim i As Integer
         Dim j As Integer
 
@@ -612,8 +611,8 @@ Partial Public Class ModbusProtocol
         Dim subResp() As ReadSpecialSubResponse
 
         res = False
-        '/Number of requests per message, and Number of recs to read
-        numByte = 4
+        '/File to read, and Number of recs to read
+        fileNumber = FILE_DEBUG
         reqCnt = 5
 
         '/Set up and dim the arrays for retrieving the data, the subrequest
@@ -638,7 +637,7 @@ Partial Public Class ModbusProtocol
         Dim buf((((reqCnt + 1) * 4) - 1)) As Byte
 
         '/Function should return a 0 if successful
-        commErr = ReadFileSingle(slaveAddress, numByte, arrReadSpecialSubReq, subResp)
+        commErr = ReadFileSingle(slaveAddress, fileNumber, arrReadSpecialSubReq, subResp)
 
         ' A failed read leaves subResp empty, so the result is False.
         If (subResp.Length > 0) Then
@@ -718,7 +717,7 @@ Partial Public Class ModbusProtocol
         '/Build Modbus Msg
         Utilities.BAAdd(msgTx, slave)
         ' Function 8 with sub-function 0 asks the slave to return the request unchanged.
-        Utilities.BAAdd(msgTx, CType(&H8, Byte))
+        Utilities.BAAdd(msgTx, CType(FunctionCode.Echo, Byte))
         Utilities.BAAdd(msgTx, CType(0, Byte))
         Utilities.BAAdd(msgTx, CType(0, Byte))
         Utilities.BAAdd(msgTx, data, MAX_ECHO_DATA_LEN)
@@ -872,7 +871,7 @@ Partial Public Class ModbusProtocol
 
                 'Until no more data to send or if there is a comm error
             Loop Until (bytesSent >= data.Length) Or _
-                       (numAttempts >= 10)
+                       (numAttempts >= MAX_PROG_FLASH_RETRIES)
             ' End of loop. Either we've sent all the packets or we've hit our 
             ' maximum resend attempt limit.
 
@@ -1008,13 +1007,13 @@ Partial Public Class ModbusProtocol
         Dim okmsg As Byte() = New Byte(3) {}
         okmsg.SetValue(CByte(slaveS), 0)
         okmsg.SetValue(CByte(ModbusProtocol.FunctionCode.ReadWriteRegisters), 1)
-        okmsg.SetValue(CByte(2 * numS), 2)
+        okmsg.SetValue(CByte(BYTES_PER_REGISTER * numS), 2)
 
         '/Check that the response is the same except for the CRC
         ok = Utilities.BACompare(msgRx, okmsg, 3)
         ' The reply carries the slave, function code 0x17 and a byte count of 2 * numS, then the
         ' data and CRC. Anything else is treated as a possible exception reply.
-        If (msgRx.Length = (2 * numS) + 5) AndAlso _
+        If (msgRx.Length = (BYTES_PER_REGISTER * numS) + MSG_READ_WRITE_REGS_LEN) AndAlso _
                 (ok <> False) AndAlso CheckCRC(msgRx) Then
 
             For pos = 0 To readRegisters.Count - 1
@@ -1024,7 +1023,7 @@ Partial Public Class ModbusProtocol
                     ' The register data starts at index 3, 2 bytes per register. Starting at
                     ' &H1600, register &H1602 is read from index 3 + 4 = 7.
                     readRegisters(pos).value = Utilities.C2BytesToInt(msgRx, 3 + _
-                                                      ((readRegisters(pos).address - addrS) * 2))
+                                                      ((readRegisters(pos).address - addrS) * BYTES_PER_REGISTER))
                 End If
             Next
 
@@ -1079,7 +1078,7 @@ Partial Public Class ModbusProtocol
 
         ' Expected reply: slave, function, byte count, 2 bytes per read register, CRC. Reading 3
         ' registers gives 5 + 6 = 11 bytes; with no reads it is 5.
-        length = 5 + (2 * readLen)
+        length = MSG_READ_WRITE_REGS_LEN + (BYTES_PER_REGISTER * readLen)
 
         Utilities.BAAdd(baseMsg, CType(slave, Byte))
         Utilities.BAAdd(baseMsg, CType(ModbusProtocol.FunctionCode.ReadWriteRegisters, Byte))
@@ -1088,7 +1087,7 @@ Partial Public Class ModbusProtocol
         Utilities.BAAdd(baseMsg, writeAddr)
         Utilities.BAAdd(baseMsg, writeLen)
         ' The byte count is one byte holding 2 bytes per written register.
-        Utilities.BAAdd(baseMsg, CType(2 * writeLen, Byte))
+        Utilities.BAAdd(baseMsg, CType(BYTES_PER_REGISTER * writeLen, Byte))
         Utilities.BAAdd(baseMsg, writeData, 0)
 
         sendCRC = GenerateCrc(baseMsg)
@@ -1167,14 +1166,14 @@ Partial Public Class ModbusProtocol
         retVal = Me.ExtractException(msgRx, ModbusProtocol.FunctionCode.ReadSpecial)
 
         '//check to see if this is an exception response
-        If (msgRx.Length > 10) Then 'not exception response
+        If (msgRx.Length > FC_READ_FILE_MSG_MIN_LEN) Then 'not exception response
             If (CByte(msgRx.GetValue(0)) = slave) Then
                 If (CByte(msgRx.GetValue(1)) = ModbusProtocol.FunctionCode.ReadSpecial) Then
                     '//make sure that the Byte count agrees with the actual number of bytes
                     byteCount = CByte(msgRx.GetValue(4))
 
 
-                    If (byteCount >= 4) Then
+                    If (byteCount >= FC_READ_FILE_MSG_MIN_COUNT) Then
                         pos = 5
                         For Each subR As ModbusProtocol.ReadSpecialSubRequest In subRequests
 
@@ -1365,7 +1364,7 @@ fileTypeCheck:
         Utilities.BAAdd(reqMsg, crc, 0)
 
         'Send request 
-        If (Me.Port.Request(reqMsg, readDataBuf, 6 + dataLength, 0) <> ErrorCodes.Success) Then
+        If (Me.Port.Request(reqMsg, readDataBuf, FC0x44_MSG_LEN + dataLength, 0) <> ErrorCodes.Success) Then
             Return -1
         End If
 
@@ -1389,7 +1388,7 @@ fileTypeCheck:
     End Function
 
     Private Function checkFC0x44(ByRef Message() As Byte, ByVal slaveAddress As Integer, ByVal packetNumber As Integer, ByVal dataLength As Integer) As Boolean
-        Return (Message.Length = (6 + dataLength)) AndAlso _
+        Return (Message.Length = (FC0x44_MSG_LEN + dataLength)) AndAlso _
            (CByte(Message.GetValue(0)) = slaveAddress) AndAlso _
            (CByte(Message.GetValue(1)) = ModbusProtocol.FunctionCode.ReadFactoryData) AndAlso _
            (CByte(Message.GetValue(2)) = packetNumber) AndAlso _
@@ -1611,7 +1610,7 @@ fileTypeCheck:
         Utilities.BAAdd(msgTx, calcCRC, 0)
 
         '//Send the msg through the 8-bit character set
-        commErr = Me.Port.Request(msgTx, buf, 6 + length, 1)
+        commErr = Me.Port.Request(msgTx, buf, FACTORY_DATA_MSG_LEN + length, 1)
 
         If (commErr = ErrorCodes.Success) Then
 
@@ -1704,7 +1703,7 @@ fileTypeCheck:
         Utilities.BAAdd(msgTx, calcCRC, 0)
 
         ' The reply is a fixed 6 bytes: slave, function, packet, length and CRC, with no data.
-        commErr = Me.Port.Request(msgTx, buf, 6, 0)
+        commErr = Me.Port.Request(msgTx, buf, FACTORY_DATA_MSG_LEN, 0)
 
         'If Error Check in the Request-Reponse
         If (commErr = ErrorCodes.Success) Then excErr = CheckFCWriteFactoryData(msgTx, buf, data.Length)
