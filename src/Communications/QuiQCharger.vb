@@ -483,7 +483,7 @@ Namespace Communications
                 SyncLock Protocol.Port
                     log.WriteLine("Program Loader Software {0}", ver.ToString)
                     Dim status As ChargerStatus = GetStatus()
-                    status.chargerState = ChargerStatus.ChargerConnect.Programming
+                    status.ChargerState = ChargerStatus.ChargerConnect.Programming
                     If worker IsNot Nothing Then
                         worker.ReportProgress(0, status)
                     End If
@@ -514,7 +514,7 @@ Namespace Communications
                 SyncLock Protocol.Port
                     log.WriteLine("Program Main Software {0}", ver.ToString)
                     Dim status As ChargerStatus = GetStatus()
-                    status.chargerState = ChargerStatus.ChargerConnect.Programming
+                    status.ChargerState = ChargerStatus.ChargerConnect.Programming
                     If worker IsNot Nothing Then
                         worker.ReportProgress(0, status)
                     End If
@@ -550,7 +550,7 @@ Namespace Communications
                 SyncLock Protocol.Port
                     log.WriteLine("Program Algorithm ID {0}", pAlg.algId)
                     Dim status As ChargerStatus = GetStatus()
-                    status.chargerState = ChargerStatus.ChargerConnect.Programming
+                    status.ChargerState = ChargerStatus.ChargerConnect.Programming
                     If worker IsNot Nothing Then
                         worker.ReportProgress(0, status)
                     End If
@@ -651,7 +651,7 @@ Namespace Communications
                     For Each pAlg As EncFile.AlgorithmRow In enc.Algorithm
                         log.WriteLine("Program Algorithm ID {0}", pAlg.algId)
                         Dim status As ChargerStatus = GetStatus()
-                        status.chargerState = ChargerStatus.ChargerConnect.Programming
+                        status.ChargerState = ChargerStatus.ChargerConnect.Programming
                         If worker IsNot Nothing Then
                             worker.ReportProgress(0, status)
                         End If
@@ -940,9 +940,9 @@ Namespace Communications
         End Function
 
         ''' <summary>
-        ''' A reply code of 2 to the ESL_REG probe write takes the path that reads only the old
-        ''' revision. Otherwise the ESL major, minor and variant are read, then the build in a
-        ''' separate read. If any path fails, an empty DQVersion is returned.
+        ''' An IllegalDataAddress reply to the ESL_REG probe write takes the path that reads only
+        ''' the old revision. Otherwise the ESL major, minor and variant are read, then the build in
+        ''' a separate read. If any path fails, an empty DQVersion is returned.
         ''' </summary>
         Public Overrides Function Software() As TorvaNo.Communications.DQVersion
 
@@ -956,7 +956,7 @@ Namespace Communications
             rv = Protocol.WriteRegisters(Slave, rl)
 
 
-            If rv = 2 Then
+            If rv = ModbusProtocol.ExceptionCode.IllegalDataAddress Then
 
                 'This is a bootlaoder FW, we can return the Bootloader FW version register and return
                 If GetOldRevisionNumbers(rVal) = ModbusProtocol.ExceptionCode.Success Then
@@ -1207,7 +1207,7 @@ Namespace Communications
 
             rl.Add(REG_CHARGEOPS.InternalTemperatureC, -1) '- 1 will return (uint)
             CalRV = Protocol.ReadRegisters(Slave, rl)
-            If (CalRV = 0) Then
+            If (CalRV = ModbusProtocol.ExceptionCode.Success) Then
                 Temp = rl.Item(0).value
 
             End If
@@ -1229,7 +1229,7 @@ Namespace Communications
             rl.Add(REG_CHARGEOPS.AHW_elapsedTime, -1)
             CalRV = Protocol.ReadRegisters(Slave, rl)
             ' Returns the raw register value, or 0 if the read fails.
-            If (CalRV = 0) Then
+            If (CalRV = ModbusProtocol.ExceptionCode.Success) Then
                 Min = rl.Item(0).value
 
             End If
@@ -1254,7 +1254,7 @@ Namespace Communications
             rl.Add(REG_CHARGEOPS.VoltageSenseFiltered, -1)
             rl.Add(REG_CHARGEOPS.PerCellFactor, -1) 'Charger contains only 1 cell
             CalRV = Protocol.ReadRegisters(Slave, rl)
-            If (CalRV = 0) Then
+            If (CalRV = ModbusProtocol.ExceptionCode.Success) Then
                 Temp = rl.Item(0).value
 
                 If Not Temp = 0 Then
@@ -1284,7 +1284,7 @@ Namespace Communications
 
             rl.Add(REG_CHARGEOPS.CurrentSenseFiltered, -1)
             CalRV = Protocol.ReadRegisters(Slave, rl)
-            If (CalRV = 0) Then
+            If (CalRV = ModbusProtocol.ExceptionCode.Success) Then
                 Current = rl.Item(0).value
 
             End If
@@ -1307,12 +1307,12 @@ Namespace Communications
             CalRV = Protocol.ReadRegisters(Slave, rl)
             ' Looks at the lowest seven bits of AlgFaults. The list is empty when the read fails
             ' or no bit is set.
-            If (CalRV = 0) Then
+            If (CalRV = ModbusProtocol.ExceptionCode.Success) Then
                 _RegVal = rl.Item(0).value
                 ' bit field
                 _CmpVal = 1
                 ' under, over, timeout, overtemp, defective, fault
-                For i As Integer = 1 To 7
+                For i As Integer = 1 To FAULTS_COUNT
                     If (_RegVal And _CmpVal) > 0 Then
                         rVal.Add(CType(_CmpVal, ChargeFaults))
                     End If
@@ -1375,7 +1375,7 @@ Namespace Communications
             rv = Protocol.ReadRegisters(Slave, rl)
 
             ' nChargeStatus is left unchanged when the read fails.
-            If (rv = 0) Then
+            If (rv = ModbusProtocol.ExceptionCode.Success) Then
                 Dim result As Int32 = rl.Item(0).value
 
                 ' only care about the most up to date status, not the cumulative status
@@ -1418,7 +1418,7 @@ Namespace Communications
                     Dim sysEvent As New RawSystemEvent
                     ' 16 = A0, 0 = （LSB）51, 3 = （MSB）51
                     sysEvent.nEventType = SystemEventType.NewBattery
-                    sysEvent.nSize = 16
+                    sysEvent.nSize = EVTSIZE_NEWBATTERY
                     ' The size is 16 with a 4-byte header, so the payload is 12 bytes: 4 for the
                     ' timestamp, 2 for the charge event number, and 6 for the code.
                     ReDim sysEvent.data(sysEvent.nSize - 4 - 1)
@@ -1530,16 +1530,16 @@ Namespace Communications
         End Function
 
         ''' <summary>
-        ''' These cases are the SystemEventType values. Any other type returns "UNKNOWN".
+        ''' Any type that is not a SystemEventType returns "UNKNOWN".
         ''' </summary>
         Public Function GetSystemEventDescription(ByVal nEventType As Int32) As String
             GetSystemEventDescription = "UNKNOWN"
             Select Case nEventType
-                Case &H20
+                Case SystemEventType.Tapping
                     GetSystemEventDescription = "Battery Tapping"
-                Case &H40
+                Case SystemEventType.SetAlgorithm
                     GetSystemEventDescription = "Set Algorithm"
-                Case &H41
+                Case SystemEventType.NewBattery
                     GetSystemEventDescription = "## NEW BATT ##"
             End Select
         End Function
@@ -1550,7 +1550,7 @@ Namespace Communications
         ''' still 0, and it is reset to 0 when the charge read fails.
         ''' </summary>
         Public Overrides Function GetStatus() As TorvaNo.Communications.ChargerStatus
-            Dim status As ChargerStatus = New ChargerStatus
+            Dim status As ChargerStatus
 
             SyncLock Protocol.Port
 
@@ -1564,7 +1564,7 @@ Namespace Communications
                 status.ElapsedTime = ""
 
                 '#Get the data specific to this charger
-                If status.chargerState = ChargerStatus.ChargerConnect.FirmwareAndSoftware Then
+                If status.ChargerState = ChargerStatus.ChargerConnect.FirmwareAndSoftware Then
 
                     If GetActiveChargeInfo( _
                         status.nAlgState, _
@@ -1769,7 +1769,7 @@ Namespace Communications
                 ' dataEvents, and the result is ProgrammingFailure.
                 For idx As Integer = 0 To nLastEvent - nFirstEvent
                     ' Update Status
-                    status.chargerState = ChargerStatus.ChargerConnect.Uploading
+                    status.ChargerState = ChargerStatus.ChargerConnect.Uploading
                     ' Report Progress
                     Dim _SpSubReq As ReadSpecialSubRequest
                     Dim _RealRecIDX As Integer
@@ -2054,11 +2054,11 @@ Namespace Communications
                         sysGenEvent.nDateStamp = Utilities.C2BytesToIntBE(byArr(4), byArr(5))
                         sysGenEvent.nTimeStamp = Utilities.C2BytesToIntBE(byArr(6), byArr(7))
                         sysGenEvent.nLastChgEventNumber = Utilities.C2BytesToInt(byArr(8), byArr(9))
-                        Dim codeBytes(5) As Byte
+                        Dim codeBytes(MAX_BATTCODE_CHARS - 1) As Byte
                         ' The NewBattery battery code occupies record bytes 10 to 15, which is
                         ' exactly MAX_BATTCODE_CHARS.
-                        Array.Copy(byArr, 10, codeBytes, 0, 6)
-                        sysGenEvent.strBatteryCode = Utilities.CBytesToStr(codeBytes, 6)
+                        Array.Copy(byArr, 10, codeBytes, 0, MAX_BATTCODE_CHARS)
+                        sysGenEvent.strBatteryCode = Utilities.CBytesToStr(codeBytes, MAX_BATTCODE_CHARS)
 
                     ' An unknown type is only traced. The method still returns True, so the event
                     ' is kept with just its header fields filled.
@@ -2178,25 +2178,25 @@ Namespace Communications
 
             ' Each list index must match the order of these Adds, because values are read back by
             ' position. Here myList(n) is register &H1C00 + n, for n from 0 to 9.
-            myList.Add(&H1C00, -1)
-            myList.Add(&H1C01, -1)
-            myList.Add(&H1C02, -1)
-            myList.Add(&H1C03, -1)
-            myList.Add(&H1C04, -1)
-            myList.Add(&H1C05, -1)
-            myList.Add(&H1C06, -1)
-            myList.Add(&H1C07, -1)
-            myList.Add(&H1C08, -1)
-            myList.Add(&H1C09, -1)
+            myList.Add(REG_CHARGEOPS.AlgState, -1)
+            myList.Add(REG_CHARGEOPS.ChargeStatusLED, -1)
+            myList.Add(REG_CHARGEOPS.ChargeFaults, -1)
+            myList.Add(REG_CHARGEOPS.ChargeExceptions, -1)
+            myList.Add(REG_CHARGEOPS.EventID, -1)
+            myList.Add(REG_CHARGEOPS.ChargeDurSecTens, -1)
+            myList.Add(REG_CHARGEOPS.VoltageRefPWM, -1)
+            myList.Add(REG_CHARGEOPS.CurrentRefPWM, -1)
+            myList.Add(REG_CHARGEOPS.VoltageSenseFiltered, -1)
+            myList.Add(REG_CHARGEOPS.CurrentSenseFiltered, -1)
             ' In myListB, index 0 is &H1C0A and index 5 is &H1C0F. Indices 6 to 9 are the charge
             ' and system first/last registers, and 10 is HardwareVersion. Inserting a register
             ' anywhere shifts every index read below.
-            myListB.Add(&H1C0A, -1)
-            myListB.Add(&H1C0B, -1)
-            myListB.Add(&H1C0C, -1)
-            myListB.Add(&H1C0D, -1)
-            myListB.Add(&H1C0E, -1)
-            myListB.Add(&H1C0F, -1)
+            myListB.Add(REG_CHARGEOPS.InternalTemperatureC, -1)
+            myListB.Add(REG_CHARGEOPS.BatteryTemperatureC, -1)
+            myListB.Add(REG_CHARGEOPS.AmpHours, -1)
+            myListB.Add(REG_CHARGEOPS.PerCellFactor, -1)
+            myListB.Add(REG_CHARGEOPS.VoltageTempCompBatt, -1)
+            myListB.Add(REG_CHARGEOPS.TerminationReason, -1)
             myListB.Add(REG_EVENTS.FirstChargeEvent, -1)
             myListB.Add(REG_EVENTS.LastChargeEvent, -1)
             myListB.Add(REG_EVENTS.FirstSystemEvent, -1)
@@ -2212,7 +2212,7 @@ Namespace Communications
             Dim retVal2 As Int32 = Protocol.ReadRegisters(Slave, myListB)
             Dim retVal3 As Int32
 
-            If ((retVal = 0) AndAlso (retVal2 = 0)) Then
+            If ((retVal = ModbusProtocol.ExceptionCode.Success) AndAlso (retVal2 = ModbusProtocol.ExceptionCode.Success)) Then
 
                 ' PerCellFactor, TerminationReason
                 nPerCellFactor = myListB(3).value
@@ -2301,7 +2301,7 @@ Namespace Communications
             ' main reads above. On failure, the INVALID_STACKREAD sentinel is reported instead of
             ' a value.
             retVal3 = Protocol.ReadRegisters(Slave, myListC)
-            If (retVal3 = 0) Then
+            If (retVal3 = ModbusProtocol.ExceptionCode.Success) Then
                 nStackSpaceRemaining = myListC(0).value
             Else
                 nStackSpaceRemaining = INVALID_STACKREAD
@@ -2313,7 +2313,7 @@ Namespace Communications
             myListC.Clear()
             myListC.Add(REG_CHARGEOPS.GPAmpHours, -1)
             retVal3 = Protocol.ReadRegisters(Slave, myListC)
-            If (retVal3 = 0) Then
+            If (retVal3 = ModbusProtocol.ExceptionCode.Success) Then
                 dGeneralAH = Utilities.SignedQ2(myListC(0).value)
             Else
                 'The FW in the build did not support the register, do nothing
