@@ -152,45 +152,45 @@ Namespace Communications
             End If
 
             ' Battery status LEDS ............................
-            If (nChargeStatus And 64) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.Inactive) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Off
                 statePerc80 = QuiqCharger.LightActionSelection.Off
             End If
 
-            If (nChargeStatus And 1) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.LessThan80) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Off
                 statePerc80 = QuiqCharger.LightActionSelection.Off
             End If
 
-            If (nChargeStatus And 2) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.GreaterThan80) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Off
                 statePerc80 = QuiqCharger.LightActionSelection.Solid
             End If
 
-            If (nChargeStatus And 4) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.Resting) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Off
                 statePerc80 = QuiqCharger.LightActionSelection.Flash
             End If
 
-            If (nChargeStatus And 8) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.Finishing) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Flash
                 statePerc80 = QuiqCharger.LightActionSelection.Off
             End If
 
-            If (nChargeStatus And 32) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.Complete) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Solid
                 statePerc80 = QuiqCharger.LightActionSelection.Off
             End If
 
-            If (nChargeStatus And 128) > 0 Then
+            If (nChargeStatus And QuiqCharger.ChargeStatus.PowerSupplyMode) > 0 Then
                 statePerc100 = QuiqCharger.LightActionSelection.Flash
                 statePerc80 = QuiqCharger.LightActionSelection.Flash
             End If
 
             ' AC LED display ............................
-            If (nExceptions And 2) > 0 Then
+            If (nExceptions And QuiqCharger.ChargeExceptions.ACOutOfRange) > 0 Then
                 stateAC = QuiqCharger.LightActionSelection.Off
-            ElseIf (nExceptions And 1) > 0 Then
+            ElseIf (nExceptions And QuiqCharger.ChargeExceptions.ACBrownOut) > 0 Then
                 stateAC = QuiqCharger.LightActionSelection.Flash
             Else
                 stateAC = QuiqCharger.LightActionSelection.Solid
