@@ -384,7 +384,7 @@ Namespace Communications
         Protected Const FT_PARITY_SPACE As Integer = 4
 
         ''' <summary>
-        ''' Open passes &amp;H0, the FT_FLOW_NONE value, to FT_SetFlowControl.
+        ''' Open passes FT_FLOW_NONE to FT_SetFlowControl.
         ''' </summary>
         Protected Const FT_FLOW_NONE As Integer = 0
         Protected Const FT_FLOW_RTS_CTS As Integer = &H100
@@ -645,8 +645,8 @@ Namespace Communications
             End If
 
             'Set flow control - None
-            DevStatus = FT_SetFlowControl(handle, &H0, &H11, &H13) 'Flow control Off, Xon/Off Characters
-            ' The call above passes flow control 0, meaning none. The XON/XOFF characters &H11 and
+            DevStatus = FT_SetFlowControl(handle, FT_FLOW_NONE, &H11, &H13) 'Flow control Off, Xon/Off Characters
+            ' The call above passes FT_FLOW_NONE, meaning none. The XON/XOFF characters &H11 and
             ' &H13 are still required by the signature.
             If DevStatus <> FT_OK Then
                 log.WriteLine("Error {0} setting flow control to 'None'.", DevStatus)
