@@ -52,30 +52,30 @@ Namespace Communications
 #Region " GetPortNames "
         Public Overrides Function GetPortNames() As List(Of String)
             Dim ret As New List(Of String)
-            Dim ret1 As CANResult
+            Dim retPcan As CANResult
             Dim ver As String = ""
 
-            ret1 = CANLight.VersionInfo(HardwareType.USB, ver)
+            retPcan = CANLight.VersionInfo(HardwareType.USB, ver)
             ver = ver.Replace(vbLf, vbCrLf)
 
             ' Only the VersionInfo result decides whether detection goes on. At most one name is
             ' returned, and the list is empty when no adapter answers.
-            If ret1 = CANResult.ERR_OK Then
+            If retPcan = CANResult.ERR_OK Then
                 Dim nr As Long = 0
-                ret1 = CANLight.GetUSBDeviceNr(nr)
-                If ret1 = CANResult.ERR_OK Then
+                retPcan = CANLight.GetUSBDeviceNr(nr)
+                If retPcan = CANResult.ERR_OK Then
                     ' Device number 3 gives the port name "PCAN-3".
                     ret.Add(PCAN_COM & CStr(nr))
 
-                ElseIf ret1 = CANResult.ERR_ILLHW Then
+                ElseIf retPcan = CANResult.ERR_ILLHW Then
                     ' When the device number reports ERR_ILLHW, the adapter is opened at 250
                     ' kbit/s and queried again. Listing ports can therefore leave the adapter
                     ' initialised.
-                    ret1 = CANLight.Init(HardwareType.USB, Baudrates.BAUD_250K, FramesType.INIT_TYPE_EX)
+                    retPcan = CANLight.Init(HardwareType.USB, Baudrates.BAUD_250K, FramesType.INIT_TYPE_EX)
 
-                    If ret1 = CANResult.ERR_OK Then
-                        ret1 = CANLight.GetUSBDeviceNr(nr)
-                        If ret1 = CANResult.ERR_OK Then
+                    If retPcan = CANResult.ERR_OK Then
+                        retPcan = CANLight.GetUSBDeviceNr(nr)
+                        If retPcan = CANResult.ERR_OK Then
                             ret.Add(PCAN_COM & CStr(nr))
 
                         End If
@@ -96,8 +96,7 @@ Namespace Communications
         ''' <remarks></remarks>
         Protected Friend Overrides Sub DiscardInBuffer()
 
-            Dim ret As CANResult
-            ret = CANLight.ResetClient(HardwareType.USB)
+            CANLight.ResetClient(HardwareType.USB)
 
         End Sub
 #End Region
@@ -117,7 +116,6 @@ Namespace Communications
 
                 Else
                     Dim newMsg As New TCLightMsg
-                    newMsg = New TCLightMsg
 
                     newMsg.ID = msg.ID
                     newMsg.MsgType = msg.MsgType
