@@ -101,8 +101,8 @@ Partial Public Class ModbusProtocol
     ' Modbus addresses.
     Protected Const MB_ADDRESS_MIN As Integer = &H0
     ''' <summary>
-    ''' Also used as the one-byte mask &amp;HFF, as the CRC seed byte and as the upper bound for
-    ''' packet numbers. Changing it affects all of those, not only address checks.
+    ''' Also used as the one-byte mask &amp;HFF and as the upper bound for packet numbers.
+    ''' Changing it affects all of those, not only address checks.
     ''' </summary>
     Protected Const MB_ADDRESS_MAX As Integer = &HFF
 
@@ -433,7 +433,7 @@ Partial Public Class ModbusProtocol
         Dim TxMessage() As Byte
         Dim RxMessage() As Byte
         Dim arrSubResponse(-1) As ModbusProtocol.ReadSpecialSubResponse
-        Dim countByte As Integer
+        Dim recordIndex As Integer
         Dim bytesToSend As Integer
         Dim res As Integer
 
@@ -473,7 +473,7 @@ Partial Public Class ModbusProtocol
                     res = ModbusProtocol.ExceptionCode.Success
 
                     '/Read each individual result starting at the 6th byte in the message array
-                    countByte = 0
+                    recordIndex = 0
                     ' A response is address, function code, two bytes, then the byte count at
                     ' index 4. Records begin at index 5. Each record is a 2-byte record number, a
                     ' 1-byte data length, then the data. With two 2-byte records, the first data
@@ -484,30 +484,30 @@ Partial Public Class ModbusProtocol
                     For Each subReq As ModbusProtocol.ReadSpecialSubRequest2 In SubRequest
 
                         Try
-                            ReDim Preserve arrSubResponse(countByte)
+                            ReDim Preserve arrSubResponse(recordIndex)
 
-                            '/Array element countByte receives the record number from the response
-                            arrSubResponse(countByte).recNum = subReq.Record
+                            '/Array element recordIndex receives the record number from the response
+                            arrSubResponse(recordIndex).recNum = subReq.Record
 
                             '/Dim the data length and save just the number of data bytes to
                             '/the SubResponse data length variable (location of this byte in 
                             '/the RxMessage array is pos)
-                            arrSubResponse(countByte).dataLen = CType(RxMessage.GetValue(pos + 2), Byte)
+                            arrSubResponse(recordIndex).dataLen = CType(RxMessage.GetValue(pos + 2), Byte)
 
                             '/Redim the array for the data that will be retrieved
-                            Dim dataBuffer(arrSubResponse(countByte).dataLen - 1) As Byte
+                            Dim dataBuffer(arrSubResponse(recordIndex).dataLen - 1) As Byte
 
                             '/Copy the data from the RxMessage array to the data buffer
-                            Array.ConstrainedCopy(RxMessage, pos + 3, dataBuffer, 0, arrSubResponse(countByte).dataLen)
+                            Array.ConstrainedCopy(RxMessage, pos + 3, dataBuffer, 0, arrSubResponse(recordIndex).dataLen)
 
                             '/Finally set the dataPriv variable to the newly received byte array
-                            arrSubResponse(countByte).dataPriv = dataBuffer
+                            arrSubResponse(recordIndex).dataPriv = dataBuffer
 
                             '/Increment the pos variable to the next record number which is 
                             '/the amount of bytes of data received for one record, plus this
                             '/record (1 byte) plus 2 bytes of the record number.
-                            pos += ((arrSubResponse(countByte).dataLen) + 3)
-                            countByte += 1
+                            pos += ((arrSubResponse(recordIndex).dataLen) + 3)
+                            recordIndex += 1
                         Catch ex As Exception
                             Trace.WriteLine("Failed during loop of ReadSpecialSubrequest2")
                         End Try
@@ -662,7 +662,7 @@ Partial Public Class ModbusProtocol
 
             '/If all stored records are the same, test if they are 0's of 255's (ones that we don't want)
             If (Not res) Then
-                If ((cmpVal <> 0) AndAlso (cmpVal <> ModbusProtocol.MB_ADDRESS_MAX)) Then
+                If ((cmpVal <> 0) AndAlso (cmpVal <> &HFF)) Then
                     res = True
                 End If
             End If
@@ -849,12 +849,11 @@ Partial Public Class ModbusProtocol
 
                 'Tell the parent thread where we are
                 If (worker IsNot Nothing) Then
-                    ' REBOOT_WAIT_MS (100) also serves as the 100 % scale. With maxPackets = 15
-                    ' and 7 packets sent: 7 * 100 \ 15 = 46 %. MinVal keeps the extra CRC packet
-                    ' from passing 100.
+                    ' With maxPackets = 15 and 7 packets sent: 7 * 100 \ 15 = 46 %. MinVal keeps
+                    ' the extra CRC packet from passing 100.
                     percentComplete = _
-                            Utilities.MinVal(((packetNumCount * ModbusProtocol.REBOOT_WAIT_MS) \ _
-                                        maxPackets), ModbusProtocol.REBOOT_WAIT_MS)
+                            Utilities.MinVal(((packetNumCount * 100) \ _
+                                        maxPackets), 100)
                     worker.ReportProgress(percentComplete)
                 End If
 
@@ -933,7 +932,7 @@ Partial Public Class ModbusProtocol
             ' The 100 ms wait comes before the final 100 % report, so progress completes only
             ' after the exit-mode write and the pause.
             If (worker IsNot Nothing) Then
-                worker.ReportProgress(ModbusProtocol.REBOOT_WAIT_MS)
+                worker.ReportProgress(100)
             End If
 
         End Try
@@ -1755,10 +1754,9 @@ fileTypeCheck:
     Public Shared Function GenerateCrc(ByVal message() As Byte) As Byte()
         Dim thisCRC(CRC_LEN - 1) As Byte
 
-        ' MB_ADDRESS_MAX is &HFF, so both halves start at &HFF and the CRC register starts at
-        ' &HFFFF, the Modbus seed. Changing MB_ADDRESS_MAX changes every CRC produced here.
-        thisCRC.SetValue(CType(MB_ADDRESS_MAX, Byte), 0)
-        thisCRC.SetValue(CType(MB_ADDRESS_MAX, Byte), 1)
+        ' Both halves start at &HFF, so the CRC register starts at &HFFFF, the Modbus seed.
+        thisCRC.SetValue(CByte(&HFF), 0)
+        thisCRC.SetValue(CByte(&HFF), 1)
 
         Return GenerateRunningCrc(message, thisCRC)
 
