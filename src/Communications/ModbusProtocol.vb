@@ -439,7 +439,7 @@ Partial Public Class ModbusProtocol
 
         res = -1
 
-        FileNumber = CType(Utilities.CToUInt(FileNumber), Integer)
+        FileNumber = Utilities.CToUInt(FileNumber)
 
         ' Outside 0..&HFF nothing is sent and -1 is returned.
         If slaveAddress >= 0 And slaveAddress <= ModbusProtocol.MB_ADDRESS_MAX Then
@@ -1590,9 +1590,9 @@ fileTypeCheck:
         excErr = ExceptionCode.UnknownFailure
         If slave < ModbusProtocol.MB_ADDRESS_MIN Or _
                slave > ModbusProtocol.MB_ADDRESS_MAX Or _
-               packet < ModbusProtocol.MB_ADDRESS_MIN Or _
+               packet < 0 Or _
                packet > ModbusProtocol.MB_ADDRESS_MAX Or _
-               length < ModbusProtocol.MB_ADDRESS_MIN Or _
+               length < 0 Or _
                length > ModbusProtocol.FACTORY_DATA_SIZE Then
 
             ' slave and packet are limited to one byte (0..&HFF) and length to 0..128.
@@ -1685,9 +1685,9 @@ fileTypeCheck:
         excErr = ExceptionCode.UnknownFailure
         If (slave < ModbusProtocol.MB_ADDRESS_MIN) Or _
                (slave > ModbusProtocol.MB_ADDRESS_MAX) Or _
-               (packet < ModbusProtocol.MB_ADDRESS_MIN) Or _
+               (packet < 0) Or _
                (packet > ModbusProtocol.MB_ADDRESS_MAX) Or _
-               (data.Length < ModbusProtocol.MB_ADDRESS_MIN) Or _
+               (data.Length < 0) Or _
                (data.Length > ModbusProtocol.FACTORY_DATA_SIZE) Then
             Return ExceptionCode.BadParameter 'error here. 
         End If

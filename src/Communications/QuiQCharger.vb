@@ -1776,7 +1776,7 @@ Namespace Communications
 
                     _RealRecIDX = idx + nFirstEvent
                     _SpSubReq = New ReadSpecialSubRequest
-                    _SpSubReq.Record = CType((idx + nFirstEvent), RecordNumber)
+                    _SpSubReq.Record = CType(_RealRecIDX, RecordNumber)
                     _SpSubReq.Count = 1
                     ' The request payload is four bytes: 3, the record number low byte, the
                     ' record number high byte, and 1. For record 300 that is 3, &H2C, &H01, 1.
